@@ -68,26 +68,28 @@ Public Class JobTests
         free.Stop()
         Using server As Process = Mono(Built("stubs/UpdateServer", "UpdateServer.exe"), """" & Path.Combine(Work, "www") & """ " & port)
             Try
-                Dim deadline As Date = Date.Now.AddSeconds(30)
-                Do Until Listening(port) OrElse Date.Now > deadline
-                    Threading.Thread.Sleep(200)
-                Loop
+                Within(30, Function() Listening(port))
                 Using program As Process = Mono(Built("src", "UCTOFTP2.exe"), "2025/ " & update.Length, "http://127.0.0.1:" & port)
-                    Assert.True(program.WaitForExit(60000), "UCTOFTP2 did not end")
+                    Dim ended As Boolean = program.WaitForExit(60000)
+                    If Not ended Then program.Kill(True)
+                    Assert.True(ended, "UCTOFTP2 did not end")
                     Assert.Equal(1, program.ExitCode)
                 End Using
                 Assert.Equal(update, File.ReadAllBytes(Path.Combine(Wwww, "aktftp.exe")))
-                Dim log As String = Path.Combine(Work, "aktftp.log")
-                deadline = Date.Now.AddSeconds(30)
-                Do Until File.Exists(log) OrElse Date.Now > deadline
-                    Threading.Thread.Sleep(200)
-                Loop
-                Assert.True(File.Exists(log), "aktftp.exe was not started")
+                Assert.True(Within(30, Function() File.Exists(Path.Combine(Work, "aktftp.log"))), "aktftp.exe was not started")
             Finally
                 server.Kill(True)
             End Try
         End Using
     End Sub
+
+    Shared Function Within(seconds As Integer, condition As Func(Of Boolean)) As Boolean
+        Dim deadline As Date = Date.Now.AddSeconds(seconds)
+        Do Until condition() OrElse Date.Now > deadline
+            Threading.Thread.Sleep(200)
+        Loop
+        Return condition()
+    End Function
 
     Shared Function Listening(port As Integer) As Boolean
         Try
