@@ -32,14 +32,19 @@ Public Class UCTOFTP
         Catch ex As Exception
             someErr = True
         Finally
-            If My.Computer.FileSystem.FileExists(fileForResult) Then
-                My.Computer.FileSystem.DeleteFile(fileForResult)
-            End If
-            If someErr = False Then
-                WriteOutput()
-                Process.Start(fileForResult)
-                setExitCode = True
-            Else
+            Try
+                If My.Computer.FileSystem.FileExists(fileForResult) Then
+                    My.Computer.FileSystem.DeleteFile(fileForResult)
+                End If
+                If someErr = False Then
+                    WriteOutput()
+                    Process.Start(fileForResult)
+                    setExitCode = True
+                End If
+            Catch ex As Exception
+                someErr = True
+            End Try
+            If someErr = True Then
                 MsgBox(ERRMSG, MsgBoxStyle.ApplicationModal + MsgBoxStyle.Information, "HLÁŠENÍ PROGRAMU UCTOFTP2...")
             End If
         End Try
@@ -74,7 +79,7 @@ Public Class UCTOFTP
         Try
             My.Computer.FileSystem.WriteAllBytes(fileForResult, outputBytes, False)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 End Class

@@ -36,25 +36,27 @@ Public Class JobTests
     <Fact>
     Sub NoArgumentsShowsErrorMessageAndExitsWithZero()
         Using program As Process = Mono(Built("src", "UCTOFTP2.exe"), "")
-            Try
-                Dim shown As Boolean = False
-                Dim deadline As Date = Date.Now.AddSeconds(60)
-                Do Until program.WaitForExit(500) OrElse Date.Now > deadline
-                    Dim window As String = Xdotool("search --name UCTOFTP2").Split(CChar(vbLf))(0)
-                    If window <> "" Then
-                        shown = True
-                        Xdotool("key --window " & window & " Return")
-                    End If
-                Loop
-                Assert.True(shown, "no message box titled UCTOFTP2 appeared")
-                Assert.True(program.HasExited)
-                Assert.Equal(0, program.ExitCode)
-                Assert.Empty(Directory.GetFileSystemEntries(Wwww))
-            Finally
-                If Not program.HasExited Then program.Kill(True)
-            End Try
+            Assert.True(AnswerMessageBox(program), "no message box titled UCTOFTP2 appeared")
+            Assert.Equal(0, program.ExitCode)
+            Assert.Empty(Directory.GetFileSystemEntries(Wwww))
         End Using
     End Sub
+
+    ' Presses Return on the message box titled UCTOFTP2 until the program ends, or ends it after 60 s; tells whether the box appeared.
+    Shared Function AnswerMessageBox(program As Process) As Boolean
+        Dim shown As Boolean = False
+        Dim deadline As Date = Date.Now.AddSeconds(60)
+        Do Until program.WaitForExit(500) OrElse Date.Now > deadline
+            Dim window As String = Xdotool("search --name UCTOFTP2").Split(CChar(vbLf))(0)
+            If window <> "" Then
+                shown = True
+                Xdotool("key --window " & window & " Return")
+            End If
+        Loop
+        If Not program.HasExited Then program.Kill(True)
+        program.WaitForExit()
+        Return shown
+    End Function
 
     <Fact>
     Sub DownloadSavesStartsUpdateAndExitsWithOne()
@@ -77,6 +79,11 @@ Public Class JobTests
                 End Using
                 Assert.Equal(update, File.ReadAllBytes(Path.Combine(Wwww, "aktftp.exe")))
                 Assert.True(Within(30, Function() File.Exists(Path.Combine(Work, "aktftp.log"))), "aktftp.exe was not started")
+                Directory.Delete(Wwww, True)
+                Using program As Process = Mono(Built("src", "UCTOFTP2.exe"), "2025/ " & update.Length, "http://127.0.0.1:" & port)
+                    Assert.True(AnswerMessageBox(program), "no error message when {wwww}\aktftp.exe can't be saved")
+                    Assert.Equal(0, program.ExitCode)
+                End Using
             Finally
                 server.Kill(True)
             End Try
