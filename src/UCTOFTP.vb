@@ -51,11 +51,11 @@ Public Class UCTOFTP
     End Sub
 
     Public Sub FetchDataFromWeb()
-        Dim ftpRequest As WebRequest = WebRequest.Create(fileForDownload)
-        Using ftpResponse As HttpWebResponse = CType(ftpRequest.GetResponse(), HttpWebResponse)
-            Using responseStream As Stream = ftpResponse.GetResponseStream()
+        Dim request As WebRequest = WebRequest.Create(fileForDownload)
+        Using response As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
+            Using responseStream As Stream = response.GetResponseStream()
                 Using outputStream As New MemoryStream()
-                    If ftpResponse.StatusCode = HttpStatusCode.OK Then
+                    If response.StatusCode = HttpStatusCode.OK Then
 
                         Dim buffer(4096) As Byte
                         Dim bytesRead As Integer
