@@ -6,7 +6,7 @@ Public Class UCTOFTP
 
     Const PATHDOWNLOADDIR As String = "http://www.updates.example/DOWNLOAD/"
     Const DOWNLOADNAME As String = "aktftp.exe"
-    Const PATHRESULDIR As String = "{wwww}\"
+    Const PATHRESULTDIR As String = "{wwww}\"
 
     Dim fileForDownload As String
     Dim downloadSize As Integer
