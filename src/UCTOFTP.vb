@@ -10,7 +10,7 @@ Public Class UCTOFTP
 
     Dim fileForDownload As String
     Dim downloadSize As Integer
-    Dim fileForResult As String = "{wwww}\" & DOWNLOADNAME
+    Dim fileForResult As String = PATHRESULTDIR & DOWNLOADNAME
     Dim outputBytes() As Byte = {}
     Dim someErr As Boolean = False
     Dim setExitCode As Boolean
