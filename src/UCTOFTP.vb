@@ -63,7 +63,7 @@ Public Class UCTOFTP
                             infoDownload.Text = String.Format("Stahuji aktualizační program: {0}%", CInt((outputStream.Length / downloadSize) * 100))
                             Application.DoEvents()
                             bytesRead = responseStream.Read(buffer, 0, 4096)
-                            If (bytesRead > 0) Then
+                            If bytesRead > 0 Then
                                 outputStream.Write(buffer, 0, bytesRead)
                             End If
                         Loop While bytesRead > 0
