@@ -76,10 +76,6 @@ Public Class UCTOFTP
     End Sub
 
     Public Sub WriteOutput()
-        Try
-            My.Computer.FileSystem.WriteAllBytes(fileForResult, outputBytes, False)
-        Catch ex As Exception
-            Throw
-        End Try
+        My.Computer.FileSystem.WriteAllBytes(fileForResult, outputBytes, False)
     End Sub
 End Class
